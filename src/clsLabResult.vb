@@ -221,7 +221,7 @@ Public Class clsLabResult
                         ' The flag is taken only when both range values are empty and labResult_TF
                         ' is filled. A psVal other than 1 or 0 gives -1. A non-numeric psVal
                         ' throws here and the catch returns 0.
-                        Return IIf(CType(drLab(0).Item("labResult_TF"), Boolean) = CType(psVal, Integer), 1, 0)
+                        Return IIf(CType(drLab(0).Item("labResult_TF"), Boolean) = CType(psVal, Boolean), 1, 0)
                     Else
                         Return -1
                     End If

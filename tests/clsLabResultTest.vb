@@ -90,6 +90,9 @@ Public Class clsLabResultTest
     <InlineData("Remarks", "4", "Adult", "男", False, -1)>
     <InlineData("Protein", "0", "Adult", "男", False, 1)>
     <InlineData("Protein", "1", "Adult", "男", False, 0)>
+    <InlineData("HBsAb", "1", "Adult", "男", False, 1)>
+    <InlineData("HBsAb", "0", "Adult", "男", False, 0)>
+    <InlineData("HBsAb", "2", "Adult", "男", False, -1)>
     Sub J6_bFulfilLabResult(ByVal psName As String, ByVal psVal As String, ByVal psAgeGrp As String, ByVal psSex As String _
                             , ByVal pbIndex As Boolean, ByVal piExpect As Integer)
         Dim lr As New clsLabResult("en", 0)
