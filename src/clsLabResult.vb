@@ -97,11 +97,12 @@ Public Class clsLabResult
     Public Sub fetchPatLabResult(ByVal psPatID As String, ByVal psConsultID As String)
         Try
 
-            ' If the query throws, the assignment is skipped and dbPatLabResult keeps its earlier
-            ' instance, so bCreatePatLabResult still reflects that instance.
+            ' If the query throws, dbPatLabResult is released, so bCreatePatLabResult gives False
+            ' and no earlier patient's rows are kept.
             dbPatLabResult = New DLL_Connection.clsDB(clsSQL.fetchPatLabResult(psPatID, psConsultID))
         Catch ex As Exception
             EL.errLog(ex, "")
+            dbPatLabResult = Nothing
         End Try
     End Sub
 
@@ -118,6 +119,7 @@ Public Class clsLabResult
             dbViewLabResult = New DLL_Connection.clsDB(clsSQL.fetchPatLabResult(psPatID, psConsultID))
         Catch ex As Exception
             EL.errLog(ex, "")
+            dbViewLabResult = Nothing
         End Try
     End Sub
 
@@ -139,6 +141,7 @@ Public Class clsLabResult
             plsb.DataSource = dbRecord.DataView
         Catch ex As Exception
             EL.errLog(ex, "")
+            plsb.DataSource = Nothing
         End Try
     End Sub
 #End Region
@@ -186,9 +189,9 @@ Public Class clsLabResult
         Dim sHighVal As String = ""
         Try
             '3 key value types to choose data row from the labResult data table
-            drLab = dbLabResult.DataTable.Select("labResult_type_" + msLang + " = '" + psType _
+            drLab = dbLabResult.DataTable.Select("labResult_type_" + msLang + " = '" + Replace(psType, "'", "''") _
                                                  + "' AND " & IIf(pbIndex = 0, "labResult_name_" + msLang, "labResult_index_" + msLang) _
-                                                 & " = '" & psName & "'")
+                                                 & " = '" & Replace(psName, "'", "''") & "'")
 
             If drLab.Length > 0 Then
                 Select Case psPatAgeGrp

@@ -25,6 +25,16 @@ Public Class clsLabResultTest
         Assert.True(lr.bSaveLabResult(psPat, psConsult, "G1", "staff1", New DLL_Connection.clsDB))
     End Sub
 
+    ''' <summary>
+    ''' Run a fetch while the database can't be reached
+    ''' </summary>
+    Private Sub fetchDBDown(ByVal pFetch As Action)
+        Dim sDB As String = Environment.GetEnvironmentVariable("TCMA_DB")
+        Environment.SetEnvironmentVariable("TCMA_DB", "Host=localhost;Port=1;Username=tcma")
+        pFetch()
+        Environment.SetEnvironmentVariable("TCMA_DB", sDB)
+    End Sub
+
     <Fact> Sub J1_dtLabResult()
         Dim dt As DataTable = New clsLabResult("en", 0).dtLabResult()
         Assert.Equal("3.5", dt.Select("labResult_name_en = 'Potassium'")(0)("labResult_other_low_val").ToString)
@@ -42,6 +52,8 @@ Public Class clsLabResultTest
         Dim dt As New DataTable
         lr.dtPatLabResult = dt
         Assert.Same(dt, lr.dtPatLabResult)
+        fetchDBDown(Sub() lr.fetchPatLabResult(sNewPat(), "C1"))
+        Assert.False(lr.bCreatePatLabResult)
     End Sub
 
     <Fact> Sub J3_fetchViewLabResult()
@@ -53,6 +65,8 @@ Public Class clsLabResultTest
         lr.fetchViewLabResult(sPat, "C1")
         Assert.Equal("4.2", lr.dtViewLabResult.Rows(0)("patLabResult_val"))
         Assert.Equal(2, lr.dtPatLabResult.Rows.Count)
+        fetchDBDown(Sub() lr.fetchViewLabResult(sNewPat(), "C1"))
+        Assert.Throws(Of NullReferenceException)(Function() lr.dtViewLabResult)
     End Sub
 
     <Fact> Sub J4_fetchLabRecord()
