@@ -159,9 +159,9 @@ Public Class clsLabResult
 
             ' If the query throws, the function ends without a Return, so it gives False.
             If dbRecord.DataView.Count > 0 Then
-                Return 1
+                Return True
             Else
-                Return 0
+                Return False
             End If
         Catch ex As Exception
             EL.errLog(ex, "")
@@ -190,7 +190,7 @@ Public Class clsLabResult
         Try
             '3 key value types to choose data row from the labResult data table
             drLab = dbLabResult.DataTable.Select("labResult_type_" + msLang + " = '" + Replace(psType, "'", "''") _
-                                                 + "' AND " & IIf(pbIndex = 0, "labResult_name_" + msLang, "labResult_index_" + msLang) _
+                                                 + "' AND " & IIf(Not pbIndex, "labResult_name_" + msLang, "labResult_index_" + msLang) _
                                                  & " = '" & Replace(psName, "'", "''") & "'")
 
             If drLab.Length > 0 Then
