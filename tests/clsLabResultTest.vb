@@ -35,12 +35,12 @@ Public Class clsLabResultTest
         Environment.SetEnvironmentVariable("TCMA_DB", sDB)
     End Sub
 
-    <Fact> Sub J1_dtLabResult()
+    <Fact> Sub dtLabResult_LoadsReferenceTable()
         Dim dt As DataTable = New clsLabResult("en", 0).dtLabResult()
         Assert.Equal("3.5", dt.Select("labResult_name_en = 'Potassium'")(0)("labResult_other_low_val").ToString)
     End Sub
 
-    <Fact> Sub J2_fetchPatLabResult()
+    <Fact> Sub fetchPatLabResult_FetchesConsultResults()
         Dim sPat As String = sNewPat()
         seed(sPat, "C1", "Potassium", "4.2", "Albumin", "3.9")
         Dim lr As New clsLabResult("en", 0)
@@ -56,7 +56,7 @@ Public Class clsLabResultTest
         Assert.False(lr.bCreatePatLabResult)
     End Sub
 
-    <Fact> Sub J3_fetchViewLabResult()
+    <Fact> Sub fetchViewLabResult_KeepsEditedResults()
         Dim sPat As String = sNewPat()
         seed(sPat, "C1", "Potassium", "4.2")
         seed(sPat, "C2", "Albumin", "3.9", "Glucose", "6")
@@ -69,7 +69,7 @@ Public Class clsLabResultTest
         Assert.Throws(Of NullReferenceException)(Function() lr.dtViewLabResult)
     End Sub
 
-    <Fact> Sub J4_fetchLabRecord()
+    <Fact> Sub fetchLabRecord_ListsConsultDates()
         Dim sPat As String = sNewPat()
         seed(sPat, "C1", "Potassium", "4.2", "Albumin", "3.9")
         seed(sPat, "C2", "Glucose", "6")
@@ -81,7 +81,7 @@ Public Class clsLabResultTest
         Assert.Equal(sPat, lsb.SelectedValue)
     End Sub
 
-    <Fact> Sub J5_bLabRecord()
+    <Fact> Sub bLabRecord_TellsWhetherRecorded()
         Dim sPat As String = sNewPat()
         Dim lr As New clsLabResult("en", 0)
         Assert.False(lr.bLabRecord(sPat))
@@ -107,15 +107,15 @@ Public Class clsLabResultTest
     <InlineData("HBsAb", "1", "Adult", "男", False, 1)>
     <InlineData("HBsAb", "0", "Adult", "男", False, 0)>
     <InlineData("HBsAb", "2", "Adult", "男", False, -1)>
-    Sub J6_bFulfilLabResult(ByVal psName As String, ByVal psVal As String, ByVal psAgeGrp As String, ByVal psSex As String _
-                            , ByVal pbIndex As Boolean, ByVal piExpect As Integer)
+    Sub bFulfilLabResult_JudgesAgainstRange(ByVal psName As String, ByVal psVal As String, ByVal psAgeGrp As String, ByVal psSex As String _
+                                            , ByVal pbIndex As Boolean, ByVal piExpect As Integer)
         Dim lr As New clsLabResult("en", 0)
         Dim dr As DataRow() = lr.dtLabResult().Select("labResult_name_en = '" & psName & "' OR labResult_index_en = '" & psName & "'")
         Dim sType As String = If(dr.Length > 0, dr(0)("labResult_type_en").ToString, "Blood")
         Assert.Equal(piExpect, lr.bFulfilLabResult(sType, psName, psVal, Nothing, psAgeGrp, psSex, pbIndex))
     End Sub
 
-    <Fact> Sub J7_bSaveLabResult()
+    <Fact> Sub bSaveLabResult_UpdatesModifiedRows()
         Dim sPat As String = sNewPat()
         seed(sPat, "C1", "Potassium", "4.2")
         Dim lr As New clsLabResult("en", 0)
@@ -128,7 +128,7 @@ Public Class clsLabResultTest
         Assert.True(lr.bSaveLabResult(sPat, "C1", "G2", "staff2", Nothing))
     End Sub
 
-    <Fact> Sub J8_dispose()
+    <Fact> Sub dispose_ReleasesTables()
         Dim lr As New clsLabResult("en", 0)
         lr.dtLabResult()
         lr.fetchPatLabResult(sNewPat(), "C1")
@@ -137,7 +137,7 @@ Public Class clsLabResultTest
         Assert.Equal(0, lr.bFulfilLabResult("Blood", "Potassium", "4", Nothing, "Adult", "男"))
     End Sub
 
-    <Fact> Sub J9_errLog()
+    <Fact> Sub errLog_LogsFailedSave()
         Dim sLog As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "errLog.txt")
         Dim lr As New clsLabResult("en", 0)
         lr.fetchPatLabResult(sNewPat(), "C1")
